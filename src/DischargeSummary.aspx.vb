@@ -446,7 +446,7 @@ Partial Class EMR_DischargeSummary
                             If Request("NewMode") = "Y" Then
                                 If dt.Rows.Count > 0 Then
                                     ''** Load Selected Details to Discharge Summary Details
-                                    Dim _dtDisDetails As DataTable = _disBll.GetDisSummaryDetl(Request("IPNO"), dt.Rows(0)("DS_SLNO"), 0)
+                                    Dim _dtDisDetails As DataTable = _disBll.GetDisSummaryDetl(Request("IPNO"), dt.Rows(0)("DS_SLNO"), dttemp.Rows(j)("SLNO"))
                                     If _dtDisDetails.Rows.Count > 0 Then
                                         If Not IsDBNull(_dtDisDetails.Rows(0)("DSC_DESCRIPTION")) Then
                                             txtdisval.Text = _dtDisDetails.Rows(0)("DSC_DESCRIPTION")
@@ -922,7 +922,12 @@ Partial Class EMR_DischargeSummary
                                 txtdisval1.Attributes.Add("placeholder", dtTitle.Rows(j)("OTC_DISPLAYDESC"))
                                 If dtOpSum.Rows.Count > 0 Then
                                     If Not IsDBNull(dtOpSum.Rows(0).Item(dtTitle.Rows(j)("OTC_DBCOLUMNNAME"))) Then
-                                        txtdisval1.Text = dtOpSum.Rows(0).Item(dtTitle.Rows(j)("OTC_DBCOLUMNNAME"))
+                                        If dtTitle.Rows(j)("OTC_TEXTTYPE") = "D" Then
+                                            Dim _dtDisDate As Date = dtOpSum.Rows(0).Item(dtTitle.Rows(j)("OTC_DBCOLUMNNAME"))
+                                            txtdisval1.Text = _dtDisDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                                        Else
+                                            txtdisval1.Text = dtOpSum.Rows(0).Item(dtTitle.Rows(j)("OTC_DBCOLUMNNAME"))
+                                        End If
                                     End If
                                 End If
 

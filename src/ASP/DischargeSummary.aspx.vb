@@ -6,6 +6,8 @@ Namespace ASP
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class emr_dischargesummary_aspx
         Inherits Global.EMR_DischargeSummary
+        ' The page reads and writes the session (EnableSessionState is on by default).
+        Implements Global.System.Web.SessionState.IRequiresSessionState
 
         Private Shared __initialized As Boolean
         Private Shared __stringResource As Object
@@ -427,7 +429,9 @@ Namespace ASP
             ' panel, not here.
             panel.ContentTemplate = New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf Me.__BuildControl__control10))
             panel.ID = "updatepanel9"
-            CType(panel, IAttributeAccessor).SetAttribute("style", "float: right")
+            ' Mono's UpdatePanel takes no attributes, so the style is set only where the panel does.
+            Dim accessor As IAttributeAccessor = TryCast(CObj(panel), IAttributeAccessor)
+            If accessor IsNot Nothing Then accessor.SetAttribute("style", "float: right")
             Me.__BuildControl__control11(panel.Triggers)
             Return panel
         End Function
