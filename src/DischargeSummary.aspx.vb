@@ -1212,8 +1212,8 @@ Partial Class EMR_DischargeSummary
                     i = i + 1
                     spName = ""
                     IPOP = ""
-                    modeHtml.AppendLine("<table class='clsOPnoteSummary' style='width:100%;' cellspacing='0' cellpadding='5' style='width:100%;'>")
                     If dsno <> dsr("OTNOTE_CODE").ToString() Then
+                        modeHtml.AppendLine("<table class='clsOPnoteSummary' style='width:100%;' cellspacing='0' cellpadding='5' style='width:100%;'>")
                         For Each dsrr As DataRow In _dt.Select("OTNOTE_CODE=" & dsr("OTNOTE_CODE") & "", "")
                             If spName <> "" Then
                                 spName = spName & ", "
@@ -1306,15 +1306,15 @@ Partial Class EMR_DischargeSummary
                         End If
 
 
+                        modeHtml.AppendLine("</table>")
+                        Dim apd As String = ""
+
+                        CopyHtml.Append("<td><input type='checkbox' id='chkselect' class='clsoperselect' data-details='" & _
+                                        modeHtml.ToString.Replace("'", """") & "' ></td>")
+                        modeHtml.Clear()
+                        CopyHtml.Append("</tr>")
                     End If
                     dsno = dsr("OTNOTE_CODE")
-                    modeHtml.AppendLine("</table>")
-                    Dim apd As String = ""
-
-                    CopyHtml.Append("<td><input type='checkbox' id='chkselect' class='clsoperselect' data-details='" & _
-                                    modeHtml.ToString.Replace("'", """") & "' ></td>")
-                    modeHtml.Clear()
-                    CopyHtml.Append("</tr>")
 
                 Next
                 CopyHtml.Append("</table></div>")

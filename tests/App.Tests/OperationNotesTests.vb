@@ -21,7 +21,7 @@ Public Class OperationNotesTests
     Public Sub OperationNotesListTheCurrentAdmissionsNotesWithImages()
         Dim _current As Object = AddNote(_ipNo, "2026-12-10 09:30", "Appendectomy")
         AddNote(NewCode("IP"), "2025-03-01 11:00", "Hernia repair")
-        Exec("INSERT INTO ot_note_surgeon (otnote_code, sp_name) VALUES (@p0, 'Dr Surgeon')", _current)
+        Exec("INSERT INTO ot_note_surgeon (otnote_code, sp_name) VALUES (@p0, 'Dr Surgeon'), (@p0, 'Dr Assistant')", _current)
         Exec("INSERT INTO ot_note_image (otnote_code, phy_desc, filename) VALUES (@p0, 'OTNotes', 'scar.png')", _current)
         WriteImage(_ptNo & "/OTNotes/scar.png", {1, 2, 3})
 
@@ -31,6 +31,8 @@ Public Class OperationNotesTests
         Assert.True(_html.IndexOf("Appendectomy") < _html.IndexOf("Hernia repair"))
         Assert.Contains("<td >Under general anaesthesia</td>", _html)
         Assert.Contains("src=""data:image/png;base64, AQID""", _html)
+        Assert.Equal(2, _html.Split({"class='clsoperselect'"}, StringSplitOptions.None).Length - 1)
+        Assert.DoesNotContain("</tr><td>", _html)
 
         _html = Browser.Open("U1", "?IpNo=" & _ipNo & "&Pt_No=" & NewCode("PT") & "&DoCode=" & _doCode).Html
         Assert.Contains("<div id=""divSurgeryDet"" style=""margin-top: 34px;overflow:auto;padding:5px;"">Data Not Available..</div>", _html)
