@@ -129,7 +129,7 @@ Partial Class EMR_DischargeSummary
                     If hdnCntrlText.Value = "TA" Then
                         Dim txtdisvalText As HtmlControls.HtmlTextArea = ptab.FindControl("txtdisval_" + (iRow + 100).ToString)
                         If Request("NewMode") = "Y" Then
-                            objTrans.DischargeText = txtdisvalText.InnerHtml.Replace("'", "''")
+                            objTrans.DischargeText = txtdisvalText.Value.Replace("'", "''")
                         Else
                             objTrans.DischargeText = txtdisvalText.Value.Replace("'", "''")
 
@@ -158,7 +158,7 @@ Partial Class EMR_DischargeSummary
                             objTrans.ColumnName = hdnDtlDesc.Value.Replace("'", "''")
                             objTrans.ColumnCode = hdnSlno.Value.Replace("'", "''")
                             If Request("NewMode") = "Y" Then
-                                objTrans.DischargeText = txtdisvalText.InnerHtml.Replace("'", "''")
+                                objTrans.DischargeText = txtdisvalText.Value.Replace("'", "''")
                             Else
                                 objTrans.DischargeText = txtdisvalText.Value.Replace("'", "''")
                             End If
@@ -294,7 +294,7 @@ Partial Class EMR_DischargeSummary
                             Next
                         End If
                         If dsTempName.Length > 50 Then
-                            dscTemp = dsTempName.Substring(50)
+                            dscTemp = dsTempName.Substring(0, 50)
                         Else
                             dscTemp = dsTempName
                         End If
@@ -342,7 +342,7 @@ Partial Class EMR_DischargeSummary
                             Next
                         End If
                         If dsTempName.Length > 50 Then
-                            dscTemp = dsTempName.Substring(50)
+                            dscTemp = dsTempName.Substring(0, 50)
                         Else
                             dscTemp = dsTempName
                         End If
@@ -517,7 +517,7 @@ Partial Class EMR_DischargeSummary
                                 Next
                             End If
                             If dsTempName.Length > 50 Then
-                                dscTemp = dsTempName.Substring(50)
+                                dscTemp = dsTempName.Substring(0, 50)
                             Else
                                 dscTemp = dsTempName
                             End If
@@ -572,7 +572,7 @@ Partial Class EMR_DischargeSummary
                                 Next
                             End If
                             If dsTempName.Length > 50 Then
-                                dscTemp = dsTempName.Substring(50)
+                                dscTemp = dsTempName.Substring(0, 50)
                             Else
                                 dscTemp = dsTempName
                             End If
@@ -671,7 +671,7 @@ Partial Class EMR_DischargeSummary
                                         txtdisval1.Attributes.Add("maxlength", "8")
                                         txtdisval1.Attributes.Add("class", "DtDate")
                                         txtdisval1.Attributes.Add("onkeypress", "return numDotOnly(event);")
-                                        hdnTextType1.Value = "N"
+                                        hdnTextType1.Value = "D"
                                     End If
                                 End If
 
@@ -1051,7 +1051,6 @@ Partial Class EMR_DischargeSummary
                             objOpSum.OpVstSummText = txtdisval1.Text.Replace("'", "''")
                             objOpSum.textmode = "T"
                         End If
-                        objOpSum.OpVstSummText = txtdisval1.Text.Replace("'", "''")
                         objOpSum.ColumnName = hdnDtlDesc.Value.Replace("'", "''")
 
                     End If
@@ -1089,7 +1088,7 @@ Partial Class EMR_DischargeSummary
     ''' <param name="e"></param>
     Protected Sub btnPreview_ServerClick(sender As Object, e As EventArgs) Handles btnPreview.ServerClick
         _genFun.RunScript(Me, "LoadPreview();", True)
-        _genFun.RunScript(Me, "$('divTools1').attr('style','display:none;');", True)
+        _genFun.RunScript(Me, "$('#divTools1').attr('style','display:none;');", True)
     End Sub
 
 
@@ -1121,6 +1120,8 @@ Partial Class EMR_DischargeSummary
                     PatientDirectory = PatientDirectory + "/"
                 End If
                 Dir = PatientDirectory & paramData("PT_NO") & "/"
+                'The patient's folder lies inside the patient files folder, else no images
+                If Not New Uri(_settingDetls.WebImagePath & "/" & PatientDirectory).IsBaseOf(New Uri(Uri.UnescapeDataString(_settingDetls.WebImagePath & "/" & Dir))) Then Return "NO"
                 For Each dr As DataRow In _dtImages.Rows
                     modeHtml.AppendLine("<div style='border: 1px solid #e8dbdb;'>")
                     If dr("ImageFrom") = "DYN" Then
@@ -1246,27 +1247,27 @@ Partial Class EMR_DischargeSummary
                         Else
                             CopyHtml.Append("<td> """ & "</td>")
                         End If
-                        CopyHtml.Append("<td >" & IIf(IsDBNull(dsr("OPRPROCEDURE")), "", dsr("OPRPROCEDURE").ToString() _
+                        CopyHtml.Append("<td >" & IIf(IsDBNull(dsr("OPRPROCEDURE")), "", HttpUtility.HtmlEncode(dsr("OPRPROCEDURE").ToString()) _
                                                       .Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
 
                         modeHtml.AppendLine("<tr>")
                         modeHtml.AppendLine("<td>Surgery Name</td>")
                         modeHtml.AppendLine("<td>:</td>")
-                        modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("OPRPROCEDURE")), "", dsr("OPRPROCEDURE").ToString() _
+                        modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("OPRPROCEDURE")), "", HttpUtility.HtmlEncode(dsr("OPRPROCEDURE").ToString()) _
                                                           .Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                         modeHtml.AppendLine("</tr>")
 
                         modeHtml.AppendLine("<tr>")
                         modeHtml.AppendLine("<td>Description</td>")
                         modeHtml.AppendLine("<td>:</td>")
-                        modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("DESC_PROC")), "", dsr("DESC_PROC").ToString() _
+                        modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("DESC_PROC")), "", HttpUtility.HtmlEncode(dsr("DESC_PROC").ToString()) _
                                                               .Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                         modeHtml.AppendLine("</tr>")
                         If Not IsDBNull(dsr("OPER_FINDINGS")) Then
                             modeHtml.AppendLine("<tr>")
                             modeHtml.AppendLine("<td>Operative findings</td>")
                             modeHtml.AppendLine("<td>:</td>")
-                            modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("OPER_FINDINGS")), "", dsr("OPER_FINDINGS").ToString() _
+                            modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("OPER_FINDINGS")), "", HttpUtility.HtmlEncode(dsr("OPER_FINDINGS").ToString()) _
                                                                   .Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                             modeHtml.AppendLine("</tr>")
                         End If
@@ -1275,7 +1276,7 @@ Partial Class EMR_DischargeSummary
                             modeHtml.AppendLine("<tr>")
                             modeHtml.AppendLine("<td>Post Operative diagnosis</td>")
                             modeHtml.AppendLine("<td>:</td>")
-                            modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("POSTOPER")), "", dsr("POSTOPER").ToString() _
+                            modeHtml.AppendLine("<td >" & IIf(IsDBNull(dsr("POSTOPER")), "", HttpUtility.HtmlEncode(dsr("POSTOPER").ToString()) _
                                                                   .Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")) & "</td>")
                             modeHtml.AppendLine("</tr>")
                         End If
@@ -1310,7 +1311,7 @@ Partial Class EMR_DischargeSummary
                         Dim apd As String = ""
 
                         CopyHtml.Append("<td><input type='checkbox' id='chkselect' class='clsoperselect' data-details='" & _
-                                        modeHtml.ToString.Replace("'", """") & "' ></td>")
+                                        modeHtml.ToString.Replace("&", "&amp;").Replace("'", """") & "' ></td>")
                         modeHtml.Clear()
                         CopyHtml.Append("</tr>")
                     End If

@@ -66,14 +66,14 @@ Public Class DischargeSummaryTests
     <Fact>
     Public Sub NewModeSaveGoesIntoDetailRows()
         Dim _browser As Browser = Browser.Open("U1", Query("&NewMode=Y"))
-        _browser.PostBack("btnSave", "txtdisval_100", "clinical text", "txtdisval1_100", "diagnosis text", "txtdisval_101", "review text")
+        _browser.PostBack("btnSave", "txtdisval_100", "clinical text", "txtdisval1_100", "fever & cough", "txtdisval_101", "review text")
         Assert.Contains("Data saved successfully", _browser.Html)
         Assert.Equal("review text", Exec("SELECT dsc_description FROM discharge_summary_detail d JOIN discharge_summary s ON s.ds_slno = d.ds_slno WHERE s.ip_no = @p0 AND d.dtc_slno = @p1", _ipNo, _review))
         Assert.Equal(DBNull.Value, Summary("dsc_clinical"))
 
         _browser = Browser.Open("U1", Query("&NewMode=Y"))
         Assert.Equal("clinical text", _browser.Field("txtdisval_100"))
-        Assert.Equal("diagnosis text", _browser.Field("txtdisval1_100"))
+        Assert.Equal("fever & cough", _browser.Field("txtdisval1_100"))
         Assert.Equal("review text", _browser.Field("txtdisval_101"))
     End Sub
 

@@ -19,7 +19,7 @@ Public Class OperationNotesTests
 
     <Fact>
     Public Sub OperationNotesListTheCurrentAdmissionsNotesWithImages()
-        Dim _current As Object = AddNote(_ipNo, "2026-12-10 09:30", "Appendectomy")
+        Dim _current As Object = AddNote(_ipNo, "2026-12-10 09:30", "Appendectomy, scar <2cm")
         AddNote(NewCode("IP"), "2025-03-01 11:00", "Hernia repair")
         Exec("INSERT INTO ot_note_surgeon (otnote_code, sp_name) VALUES (@p0, 'Dr Surgeon'), (@p0, 'Dr Assistant')", _current)
         Exec("INSERT INTO ot_note_image (otnote_code, phy_desc, filename) VALUES (@p0, 'OTNotes', 'scar.png')", _current)
@@ -30,6 +30,8 @@ Public Class OperationNotesTests
         Assert.Contains("<tr class='clsOtherdata' style='display:none;'><td> 01/03/2025 ", _html)
         Assert.True(_html.IndexOf("Appendectomy") < _html.IndexOf("Hernia repair"))
         Assert.Contains("<td >Under general anaesthesia</td>", _html)
+        Assert.Contains("<td >Appendectomy, scar &lt;2cm</td>", _html)
+        Assert.Contains("<td >Appendectomy, scar &amp;lt;2cm</td>", _html)
         Assert.Contains("src=""data:image/png;base64, AQID""", _html)
         Assert.Equal(2, _html.Split({"class='clsoperselect'"}, StringSplitOptions.None).Length - 1)
         Assert.DoesNotContain("</tr><td>", _html)
@@ -45,17 +47,18 @@ Public Class OperationNotesTests
         WriteImage("EMRForms/" & _ptNo & "/drawing.png", {4, 5, 6})
         WriteImage("DischargeSummaryFiles/" & _ptNo & "/xray.png", {7, 8, 9})
 
-        Dim _json As String = LoadDischargeImages(_ipNo)
+        Dim _json As String = LoadDischargeImages(_ipNo, _ptNo)
         Assert.Contains("1. Wound drawing", _json)
         Assert.Contains("2. xray.png", _json)
         Assert.Contains("base64, BAUG", _json)
         Assert.Contains("base64, BwgJ", _json)
-        Assert.Equal("{""d"":""NO""}", LoadDischargeImages(NewCode("IP")))
+        Assert.Equal("{""d"":""NO""}", LoadDischargeImages(NewCode("IP"), _ptNo))
+        Assert.Equal("{""d"":""NO""}", LoadDischargeImages(_ipNo, "../" & _ptNo))
     End Sub
 
-    Private Function LoadDischargeImages(ByVal ipNo As String) As String
+    Private Function LoadDischargeImages(ByVal ipNo As String, ByVal ptNo As String) As String
         Dim _browser As New Browser
-        Dim _body As String = "{""paramData"":{""IPNO"":""" & ipNo & """,""CVSLNO"":"""",""TRSLNo"":"""",""DoCode"":""" & _doCode & """,""PT_NO"":""" & _ptNo & """}}"
+        Dim _body As String = "{""paramData"":{""IPNO"":""" & ipNo & """,""CVSLNO"":"""",""TRSLNo"":"""",""DoCode"":""" & _doCode & """,""PT_NO"":""" & ptNo & """}}"
         _browser.Request(HttpMethod.Post, Browser.PagePath & "/loadDischargeImages", New StringContent(_body, Encoding.UTF8, "application/json"))
         Return _browser.Html
     End Function
