@@ -29,7 +29,7 @@ Partial Class EMR_DischargeSummary
         Else
             If Not IsPostBack Then
 
-                Dim blnTrs As Boolean = _disSum.UpdateTrslno(Request("TrSlno"), Request("IpNo"), Request("DoCode"))
+                _disSum.UpdateTrslno(Request("TrSlno"), Request("IpNo"), Request("DoCode"))
                 LoadOperationNotes()
             Else
                 hdnChanged.Value = "1"
@@ -98,8 +98,7 @@ Partial Class EMR_DischargeSummary
 
     Protected Sub btnDSUser_ServerClick(sender As Object, e As EventArgs) Handles btnDSUser.ServerClick
         Dim _bllIP As New IPDischargeBLL
-        Dim _dtDTitle As New DataTable
-        _dtDTitle = _bllIP.CheckDSOpenUser(Request("Pt_No"), Request("IPNO"), Request("CvSlno"), "C")
+        _bllIP.CheckDSOpenUser(Request("Pt_No"), Request("IPNO"), Request("CvSlno"), "C")
     End Sub
 #Region "Save Details"
 
@@ -110,7 +109,6 @@ Partial Class EMR_DischargeSummary
         Dim dt As New DataTable
         Dim _disBll As New DischargeSummaryBLL
         Dim _listTrans As New List(Of DischargeSummaryTransDto)
-        Dim dtDisTemp As New DataTable
         Try
             Dim objTrans As DischargeSummaryTransDto
             Dim blnRslt As Boolean
@@ -223,17 +221,13 @@ Partial Class EMR_DischargeSummary
 
             CopyHtml = ""
 
-            Dim iIndex As Integer = 0
             Dim _ptab As New HtmlControls.HtmlTable
-            Dim _dtSystemNotes As DataTable
 
             Dim j As Integer = 0
             Dim dscdepcode As String = ""
 
             _bllIPTemplate = New IPNursingNotesBLL
-            _dtSystemNotes = New DataTable
 
-            Dim objTrans As New DischargeSummaryTransDto
             Dim objDoctor As New DoctorSettingsDto
             Dim _bllSettings As New SettingsBLL
             Dim _bllClinicalSummary As New ClinicalSummaryBLL
@@ -754,18 +748,12 @@ Partial Class EMR_DischargeSummary
         Dim _bllOpSum As OpVisitSummaryBLL
         Try
             Dim ptab As HtmlControls.HtmlTable = New HtmlControls.HtmlTable
-            Dim dtDischarge As New DataTable
-            Dim _bllIPTemplate As IPNursingNotesBLL
             Dim j As Integer = 0
             Dim CopyHtml As String
             CopyHtml = ""
-            Dim dtTemp As DataTable
             Dim dtOpSum As DataTable
-            dtTemp = New DataTable
             Dim iSiNo As Integer = 0
-            Dim iSiNo1 As Integer = 0
 
-            _bllIPTemplate = New IPNursingNotesBLL
             _bllOpSum = New OpVisitSummaryBLL
             dtOpSum = _bllOpSum.GetOpvisitSummary(Request("Pt_No"), Request("VisitNo"), Request("DoCode"))
             dtTitle = dcDis.GetDepartmentCode(Request("doCode"))
@@ -950,9 +938,6 @@ Partial Class EMR_DischargeSummary
 
 
                     End If
-                    If j = iLen Then
-
-                    End If
                     ptab.Controls.Add(_ptr)
                     If j = iLen Then
                         Exit While
@@ -974,19 +959,16 @@ Partial Class EMR_DischargeSummary
 
 #Region "save Op visit summary details"
     Sub SaveOpVisitSumm()
-        Dim dt As New DataTable
         Dim _gen As GenFunction
         Dim _bllOpVstSummary As New OpVisitSummaryBLL
         Dim objClinicalSum As List(Of OpVisitSummaryDTO)
         objClinicalSum = New List(Of OpVisitSummaryDTO)
         Dim blnRes As Boolean
         Dim ptab As HtmlControls.HtmlTable = New HtmlControls.HtmlTable
-        Dim dtDischarge As New DataTable
 
         _gen = New GenFunction
         Try
             Dim objOpSum As OpVisitSummaryDTO
-            Dim chpVal As String
             ptab = PlaceHoldDischarge.FindControl("TabDischarge")
 
             For iRow = 0 To ptab.Controls.Count - 1
@@ -1103,7 +1085,6 @@ Partial Class EMR_DischargeSummary
         Dim Dir As String = ""
         Dim i As Integer = 1
         Dim PatientDirectory As String = ""
-        Dim str As String
 
         Try
             _genFun = New GenFunction
@@ -1144,8 +1125,7 @@ Partial Class EMR_DischargeSummary
                     i = i + 1
                 Next
 
-                str = modeHtml.ToString()
-                Return str
+                Return modeHtml.ToString()
             Else
                 Return "NO"
             End If
@@ -1186,7 +1166,6 @@ Partial Class EMR_DischargeSummary
 
         Try
             _dt = _ClinicalSum.GetSurgeryDetails("", Request("Pt_No"), "", "", DateTime.MinValue)
-            Dim i As Integer = 0
 
 
             If _dt.Rows.Count > 0 Then
@@ -1210,7 +1189,6 @@ Partial Class EMR_DischargeSummary
                 Dim spName As String = ""
                 Dim IPOP As String = ""
                 For Each dsr As DataRow In _dt.Select("", "OT_DATE desc")
-                    i = i + 1
                     spName = ""
                     IPOP = ""
                     If dsno <> dsr("OTNOTE_CODE").ToString() Then
@@ -1295,10 +1273,8 @@ Partial Class EMR_DischargeSummary
                             Dim _imgStr As String = ""
 
                             modeHtml.AppendLine("<tr><td colspan='3'><table class='TableData FS11 ' style='width:100%;'>")
-                            Dim iImg As Integer = 0
                             modeHtml.AppendLine("<tr><td>")
                             For Each dr As DataRow In _dtImages.Rows
-                                iImg = iImg + 1
                                 _imgStr = _settingDetls.WebImagePath & "/" & Request("Pt_No") & "/" & dr("Phy_DESC") & "/" & dr("FILENAME")
                                 modeHtml.AppendLine("<img data-dsclass='clsopnoteDSImage' width='250px' src='" + GetImageDataAsBase64(_imgStr) + "' />")
                             Next
@@ -1308,7 +1284,6 @@ Partial Class EMR_DischargeSummary
 
 
                         modeHtml.AppendLine("</table>")
-                        Dim apd As String = ""
 
                         CopyHtml.Append("<td><input type='checkbox' id='chkselect' class='clsoperselect' data-details='" & _
                                         modeHtml.ToString.Replace("&", "&amp;").Replace("'", """") & "' ></td>")
@@ -1339,19 +1314,15 @@ Partial Class EMR_DischargeSummary
         _gen = New GenFunction
         Try
             Dim _dtDisTemp As New DataTable
-            Dim hdndets As HtmlControls.HtmlInputHidden
             Dim hdnSlno As HtmlControls.HtmlInputHidden
             Dim hdnCntrlText As HtmlControls.HtmlInputHidden
-            Dim hdnTextType As HtmlControls.HtmlInputHidden
             _dtDTemp = _disBll.GetDischargeSummTemplate(hdndpCode.Value, Val(hdnDtSlno.Value))
             If _dtDTemp.Rows.Count > 0 Then
                 ptab = PlaceHoldDischarge.FindControl("TabDischarge")
 
                 For iRow = 0 To ptab.Controls.Count - 1
-                    hdndets = ptab.FindControl("hdnCol_" + (iRow + 100).ToString)
                     hdnSlno = ptab.FindControl("hdnColCod_" + (iRow + 100).ToString)
                     hdnCntrlText = ptab.FindControl("hdnCntrl_" + (iRow + 100).ToString)
-                    hdnTextType = ptab.FindControl("hdnTextType_" + (iRow + 100).ToString)
                     If _dtDTemp.Select("SLNO=" & hdnSlno.Value & " and DTC_DESCRIPTION is not null", "").Length > 0 Then
                         _dtDisTemp = _dtDTemp.Select("SLNO=" & hdnSlno.Value & "", "").CopyToDataTable()
                         If hdnCntrlText.Value = "TA" Then
@@ -1366,7 +1337,6 @@ Partial Class EMR_DischargeSummary
                     End If
                     hdnCntrlText = ptab.FindControl("hdnCntrl1_" + (iRow + 100).ToString)
                     If Not hdnCntrlText Is Nothing Then
-                        hdndets = ptab.FindControl("hdnCol1_" + (iRow + 100).ToString)
                         hdnSlno = ptab.FindControl("hdnColCod1_" + (iRow + 100).ToString)
                         If _dtDTemp.Select("SLNO=" & hdnSlno.Value & " and DTC_DESCRIPTION is not null", "").Length > 0 Then
                             _dtDisTemp = _dtDTemp.Select("SLNO=" & hdnSlno.Value & "", "").CopyToDataTable()
