@@ -86,7 +86,7 @@ Partial Class EMR_DischargeSummary
 #End Region
 
 #Region "Get Patient Assestment Details"
-    Protected Sub btnSave_ServerClick(sender As Object, e As EventArgs) Handles btnSave.Click
+    Protected Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         If Request("OPIP") = "OP" Then
             SaveOpVisitSumm()
         Else
@@ -165,10 +165,10 @@ Partial Class EMR_DischargeSummary
                             Dim txtdisval1 As TextBox
                             Dim hdnTextType1 As HtmlControls.HtmlInputHidden
                             txtdisval1 = ptab.FindControl("txtdisval1_" + (iRow + 100).ToString)
-                            hdnTextType = ptab.FindControl("hdnTextType1_" + (iRow + 100).ToString)
+                            hdnTextType1 = ptab.FindControl("hdnTextType1_" + (iRow + 100).ToString)
                             hdnDtlDesc = ptab.FindControl("hdnCol1_" + (iRow + 100).ToString)
                             hdnSlno = ptab.FindControl("hdnColCod1_" + (iRow + 100).ToString)
-                            If hdnTextType.Value = "D" Then
+                            If hdnTextType1.Value = "D" Then
                                 If txtdisval1.Text <> "" Then
                                     objTrans.textmode = "D"
                                 End If
@@ -961,8 +961,8 @@ Partial Class EMR_DischargeSummary
     Sub SaveOpVisitSumm()
         Dim _gen As GenFunction
         Dim _bllOpVstSummary As New OpVisitSummaryBLL
-        Dim objClinicalSum As List(Of OpVisitSummaryDTO)
-        objClinicalSum = New List(Of OpVisitSummaryDTO)
+        Dim _listOpSum As List(Of OpVisitSummaryDTO)
+        _listOpSum = New List(Of OpVisitSummaryDTO)
         Dim blnRes As Boolean
         Dim ptab As HtmlControls.HtmlTable = New HtmlControls.HtmlTable
 
@@ -1000,7 +1000,7 @@ Partial Class EMR_DischargeSummary
                     End If
                 End If
                 If objOpSum.textmode <> "" Then
-                    objClinicalSum.Add(objOpSum)
+                    _listOpSum.Add(objOpSum)
                 End If
                 objOpSum = New OpVisitSummaryDTO
                 hdnCntrlText = ptab.FindControl("hdnCntrl1_" + (iRow + 100).ToString)
@@ -1016,15 +1016,15 @@ Partial Class EMR_DischargeSummary
                         Dim txtdisval1 As TextBox
                         Dim hdnTextType1 As HtmlControls.HtmlInputHidden
                         txtdisval1 = ptab.FindControl("txtdisval1_" + (iRow + 100).ToString)
-                        hdnTextType = ptab.FindControl("hdnTextType1_" + (iRow + 100).ToString)
+                        hdnTextType1 = ptab.FindControl("hdnTextType1_" + (iRow + 100).ToString)
                         hdnDtlDesc = ptab.FindControl("hdnCol1_" + (iRow + 100).ToString)
-                        If hdnTextType.Value = "D" Then
+                        If hdnTextType1.Value = "D" Then
                             If txtdisval1.Text <> "" Then
                                 _gen.ConvertToDate(txtdisval1.Text, objOpSum.OpVstSummDate, "dd/MM/yyyy")
                                 objOpSum.textmode = "D"
                             End If
 
-                        ElseIf hdnTextType.Value = "N" Then
+                        ElseIf hdnTextType1.Value = "N" Then
                             If txtdisval1.Text <> "" Then
                                 objOpSum.OpVstSummText = Val(txtdisval1.Text)
                                 objOpSum.textmode = "N"
@@ -1037,17 +1037,17 @@ Partial Class EMR_DischargeSummary
 
                     End If
                     If objOpSum.textmode <> "" Then
-                        objClinicalSum.Add(objOpSum)
+                        _listOpSum.Add(objOpSum)
                     End If
                 End If
 
             Next
-            If objClinicalSum.Count < 1 Then
+            If _listOpSum.Count < 1 Then
                 _gen.RunScript(Me, "ShowError('Info','All fields cannot be blank.');", True)
                 Return
             End If
 
-            blnRes = _bllOpVstSummary.SaveEditOpVisitSummary(objClinicalSum, Request("PT_NO"), Request("VisitNo"), Request("DoCode"))
+            blnRes = _bllOpVstSummary.SaveEditOpVisitSummary(_listOpSum, Request("PT_NO"), Request("VisitNo"), Request("DoCode"))
             If blnRes = True Then
                 _gen.RunScript(Me, "ShowSuccess();", True)
             Else
@@ -1350,9 +1350,9 @@ Partial Class EMR_DischargeSummary
                                 End If
 
                             Else
-                                Dim txtdisval4 As TextBox
-                                txtdisval4 = ptab.FindControl("txtdisval1_" + (iRow + 100).ToString)
-                                txtdisval4.Text = txtdisval4.Text + vbCrLf + _dtDisTemp.Rows(0)("DTC_DESCRIPTION").ToString()
+                                Dim txtdisval1 As TextBox
+                                txtdisval1 = ptab.FindControl("txtdisval1_" + (iRow + 100).ToString)
+                                txtdisval1.Text = txtdisval1.Text + vbCrLf + _dtDisTemp.Rows(0)("DTC_DESCRIPTION").ToString()
                             End If
                         Else
                             _dtDisTemp.Clear()
